@@ -7,8 +7,6 @@ Partial Public Class Form1
     ''' GridMaxX also serves as the brick width when drawing walls.
     ''' </summary>
     Private Const GridMaxX As Integer = 24
-    Private n As String
-    Private t As String
     Private at As Random
 
 

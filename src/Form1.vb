@@ -60,6 +60,7 @@ Partial Public Class Form1
     Dim freezeTimer As Integer = 0
     Dim shakeTimer As Integer = 0
     Dim grenades As New List(Of Grenade)
+    Dim grenadesize As Integer = 12
 
     Dim dashTimer As Integer = 0
     Dim dashCooldown As Integer = 0
