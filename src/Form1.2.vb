@@ -389,6 +389,8 @@ Partial Public Class Form1
         If length > 0 Then
             playerVX += (dx / length) * 0.8
             playerVY += (dy / length) * 0.8
+            faceX = dx
+            faceY = dy
         End If
         ' Horizontal and vertical moves are resolved separately, so a diagonal push against a wall
         ' slides along it. CInt rounds .5 to the nearest even number, so a speed under 0.5 moves
