@@ -668,7 +668,7 @@ Partial Public Class Form1
             "THE GRASS APOCALYPSE!"
         }
         Dim bossTitle As String
-        Dim randomTitle As Integer = rnd.Next(1)
+        Dim randomTitle As Integer = rnd.Next(2)
         If randomTitle = 0 Then
             bossTitle = bossTitles(rnd.Next(bossTitles.Length))
         Else
