@@ -10,6 +10,15 @@ Public Class GameDriver
     Private Const Members As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
     Public ReadOnly Form As Form1
     Public ReadOnly SaveDir As String
+    ' Form1 clears these lists but never replaces them, so each is fetched once.
+    Public ReadOnly Goats As List(Of Form1.Goat)
+    Public ReadOnly Walls As List(Of Form1.Wall)
+    Public ReadOnly Bullets As List(Of Form1.Bullet)
+    Public ReadOnly Explosions As List(Of Form1.Explosion)
+    Public ReadOnly PowerUps As List(Of Form1.PowerUp)
+    Public ReadOnly Portals As List(Of Form1.Portal)
+    Public ReadOnly DamageTexts As List(Of Form1.DamageText)
+    Public ReadOnly Grenades As List(Of Form1.Grenade)
 
     ''' <summary>
     ''' A saved high score, when given, is written before the form loads. rnd is seeded before
@@ -25,6 +34,14 @@ Public Class GameDriver
         End If
         Form = New Form1()
         Me("rnd") = New Random(seed)
+        Goats = Me("goats")
+        Walls = Me("walls")
+        Bullets = Me("bullets")
+        Explosions = Me("explosions")
+        PowerUps = Me("powerups")
+        Portals = Me("portals")
+        DamageTexts = Me("damageTexts")
+        Grenades = Me("grenades")
         Form.Show()
         ' Frames come from Tick alone, not from the timer's own schedule.
         GameTimer.Enabled = False
@@ -152,54 +169,6 @@ Public Class GameDriver
         Me("playerX") = 300
         Me("playerY") = 300
     End Sub
-
-    Public ReadOnly Property Goats As List(Of Form1.Goat)
-        Get
-            Return CType(Me("goats"), List(Of Form1.Goat))
-        End Get
-    End Property
-
-    Public ReadOnly Property Walls As List(Of Form1.Wall)
-        Get
-            Return CType(Me("walls"), List(Of Form1.Wall))
-        End Get
-    End Property
-
-    Public ReadOnly Property Bullets As List(Of Form1.Bullet)
-        Get
-            Return CType(Me("bullets"), List(Of Form1.Bullet))
-        End Get
-    End Property
-
-    Public ReadOnly Property Explosions As List(Of Form1.Explosion)
-        Get
-            Return CType(Me("explosions"), List(Of Form1.Explosion))
-        End Get
-    End Property
-
-    Public ReadOnly Property PowerUps As List(Of Form1.PowerUp)
-        Get
-            Return CType(Me("powerups"), List(Of Form1.PowerUp))
-        End Get
-    End Property
-
-    Public ReadOnly Property Portals As List(Of Form1.Portal)
-        Get
-            Return CType(Me("portals"), List(Of Form1.Portal))
-        End Get
-    End Property
-
-    Public ReadOnly Property DamageTexts As List(Of Form1.DamageText)
-        Get
-            Return CType(Me("damageTexts"), List(Of Form1.DamageText))
-        End Get
-    End Property
-
-    Public ReadOnly Property Grenades As List(Of Form1.Grenade)
-        Get
-            Return CType(Me("grenades"), List(Of Form1.Grenade))
-        End Get
-    End Property
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not Form.IsDisposed Then Form.Dispose()

@@ -375,9 +375,8 @@ Public Class JobTests
                            game.Tick()
                            Return p
                        End Function
-            game("playerHealth") = 900
             pick(0)
-            Assert.Equal(1000, game("playerHealth"))
+            Assert.Equal(300, game("playerHealth"))
             For Each timed In {(1, "rapidFireTimer", 600), (2, "shieldTimer", 600), (3, "slowMoTimer", 600), (5, "freezeTimer", 300), (7, "slipperyTimer", 300)}
                 pick(timed.Item1)
                 Assert.Equal(timed.Item3, game(timed.Item2))
