@@ -387,8 +387,8 @@ Partial Public Class Form1
         ' This push comes after the ±6 clamp, so an axis can carry up to 6.8 into the move.
         ' Diagonal input is normalised, adding about 0.57 per axis instead of 0.8.
         If length > 0 Then
-            playerVX += (dx / length) * 0.8
-            playerVY += (dy / length) * 0.8
+            playerVX += (dx / length) * If(reverseControls, -0.8, 0.8)
+            playerVY += (dy / length) * If(reverseControls, -0.8, 0.8)
             faceX = dx
             faceY = dy
         End If

@@ -494,6 +494,12 @@ Public Class JobTests
         Using game As New GameDriver()
             game.StartCalm()
             game("freezeTimer") = 1000
+            game("reverseControls") = True
+            game("reverseTimer") = 50
+            game.Key(Keys.Right)
+            game.Tick(5)
+            Assert.True(CInt(game("playerX")) < 300, "reversed controls send Right to the left")
+            game.KeyUp(Keys.Right)
             game("worldTime") = 58
             game.Tick()
             Assert.Equal(99, game("playerHealth"))
