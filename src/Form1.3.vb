@@ -692,8 +692,8 @@ Partial Public Class Form1
             b.Update(rnd)
             ' Moves ten times the direction left by Update. A boss bullet of length 2 covers about
             ' 20 pixels per call if Update keeps it.
-            b.X = CInt(b.X + b.DX * 10)
-            b.Y = CInt(b.Y + b.DY * 10)
+            b.X = b.X + b.DX * 10
+            b.Y = b.Y + b.DY * 10
 
             ' Off-screen bullets are dropped before any wall test.
             If b.X < 0 OrElse b.X > 900 OrElse b.Y < 0 OrElse b.Y > 700 Then

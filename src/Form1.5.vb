@@ -18,8 +18,8 @@ Partial Public Class Form1
                 g.FillRectangle(Brushes.Gold, bulletRect)
 
                 ' Small googly eyes
-                Dim bulletX = b.X
-                Dim bulletY = b.Y
+                Dim bulletX As Integer = b.X
+                Dim bulletY As Integer = b.Y
                 ' Each bullet has a 1-in-120 chance per paint to show its face, so faces flicker
                 ' rather than stay.
                 If rnd.Next(120) = 0 Then

@@ -376,7 +376,7 @@ Partial Public Class Form1
         BananaLauncher
     End Enum
     Class Bullet
-        Public X, Y As Integer
+        Public X, Y As Double
         Public DX, DY As Double
         Public WobbleTimer As Integer = 0
         Public IsConfused As Boolean = False
@@ -384,8 +384,6 @@ Partial Public Class Form1
 
         Sub Update(rng As Random)
 
-            ' X and Y are Integer, so with a unit direction any component below 0.5 makes no
-            ' progress on that axis.
             X += DX
             Y += DY
 

@@ -312,8 +312,9 @@ Public Class JobTests
     Public Sub Job19_ShootingGoats()
         Dim target As New Form1.Goat With {.X = 500, .Y = 300, .Infected = True, .Health = 2}
         Dim bystander As New Form1.Goat With {.X = 500, .Y = 500}
+        Dim far As New Form1.Goat With {.X = 700, .Y = 449, .Infected = True, .Health = 5}
         Using game As New GameDriver()
-            game.StartCalm(target, bystander)
+            game.StartCalm(target, bystander, far)
             game("freezeTimer") = 1000
             game("score") = 1000
             Dim shoot = Sub(g As Form1.Goat)
@@ -330,6 +331,10 @@ Public Class JobTests
             shoot(bystander)
             Assert.False(bystander.Alive)
             Assert.Equal(1020, game("score"))
+            ' A unit-length aim 20 degrees below the x axis reaches a goat 400 px away on that line.
+            game.Bullets.Add(New Form1.Bullet With {.X = 312, .Y = 316, .DX = Math.Cos(Math.PI / 9), .DY = Math.Sin(Math.PI / 9)})
+            game.Tick(40)
+            Assert.Equal(4, far.Health)
         End Using
     End Sub
 
