@@ -5,9 +5,7 @@ Partial Public Class Form1
 
         For Each b In bullets
 
-            ' This checks the current weapon, not each bullet's own type, so switching weapons
-            ' redraws every bullet already in flight.
-            If currentWeapon = WeaponType.BananaLauncher Then
+            If b.IsBanana Then
                 DrawBanana(g, b.X, b.Y)
 
             Else

@@ -693,7 +693,8 @@ Partial Public Class Form1
                 .X = playerX,
                 .Y = playerY,
                 .DX = faceX * 3,
-                .DY = faceY * 3
+                .DY = faceY * 3,
+                .IsBanana = True
             })
                 shootCooldown = TILE
                 damageTexts.Add(New DamageText With {

@@ -381,6 +381,7 @@ Partial Public Class Form1
         Public WobbleTimer As Integer = 0
         Public IsConfused As Boolean = False
         Public Bounced As Boolean
+        Public IsBanana As Boolean
 
         Sub Update(rng As Random)
 
