@@ -331,7 +331,9 @@ Public Class JobTests
             shoot(bystander)
             Assert.False(bystander.Alive)
             Assert.Equal(1020, game("score"))
-            ' A unit-length aim 20 degrees below the x axis reaches a goat 400 px away on that line.
+            ' A unit-length aim 20 degrees below the x axis reaches a goat 400 px away on that line
+            ' (this seed gives no wobble on the way).
+            game("rnd") = New Random(1)
             game.Bullets.Add(New Form1.Bullet With {.X = 312, .Y = 316, .DX = Math.Cos(Math.PI / 9), .DY = Math.Sin(Math.PI / 9)})
             game.Tick(40)
             Assert.Equal(4, far.Health)
