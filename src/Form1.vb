@@ -212,14 +212,15 @@ Partial Public Class Form1
         Next
 
         For Each w In walls
-            ' Only the cell holding the wall's top-left corner is marked. For example, a wall at
-            ' X=250, Y=130 marks cell (6, 3), whatever the wall's width.
-            Dim gx = w.Rect.X \ TILE
-            Dim gy = w.Rect.Y \ TILE
-
-            If gx >= 0 AndAlso gx <= GridMaxX AndAlso gy >= 0 AndAlso gy <= GridMaxY Then
-                grid(gx, gy) = True
-            End If
+            ' Every cell the wall covers is marked. For example, a wall at X=250, Y=130, 120 wide
+            ' and 20 high marks cells (6, 3) to (9, 3).
+            For gx = w.Rect.X \ TILE To (w.Rect.Right - 1) \ TILE
+                For gy = w.Rect.Y \ TILE To (w.Rect.Bottom - 1) \ TILE
+                    If gx >= 0 AndAlso gx <= GridMaxX AndAlso gy >= 0 AndAlso gy <= GridMaxY Then
+                        grid(gx, gy) = True
+                    End If
+                Next
+            Next
         Next
     End Sub
 
