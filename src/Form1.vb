@@ -442,13 +442,14 @@ Partial Public Class Form1
                 BuildGrid()
 
                 ' The divisor 40 equals TILE, so this is the player's grid cell. For example,
-                ' (300, 300) gives cell (7, 7).
-                Dim startPoint As New Point(playerX \ 40, playerY \ 40)
+                ' (300, 300) gives cell (7, 7). A player off the grid starts from an edge cell.
+                Dim startPoint = ClampGrid(New Point(playerX \ 40, playerY \ 40))
                 Dim endPoint As New Point(12, 9)
 
                 Dim path = FindPath(startPoint, endPoint)
 
-                If path.Count > 0 Then
+                ' A player already in the goal cell needs no path.
+                If path.Count > 0 OrElse startPoint = endPoint Then
                     ' Exits only the attempt loop, then moves on to the next wall.
                     Exit For
                 Else
