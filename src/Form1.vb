@@ -734,11 +734,12 @@ Partial Public Class Form1
                 playerY = resolved.Y
 
             Else
-                ' Once AIdist reaches 400, the player is placed at random (1..799 on each axis),
-                ' pushed out of walls, and the counter resets to 1.
+                ' Once AIdist reaches 400, the player is placed at random (1..799 across, and down
+                ' to 30 px above the bottom of the window), pushed out of walls, and the counter
+                ' resets to 1.
                 If AIdist >= 400 Then
                     playerX = rnd.Next(1, 800)
-                    playerY = rnd.Next(1, 800)
+                    playerY = rnd.Next(1, ClientSize.Height - 30)
                     Dim playerRectAI As New Rectangle(playerX, playerY, 30, 30)
                     Dim resolved = ResolveWallCollision(playerRectAI)
                     playerX = resolved.X
