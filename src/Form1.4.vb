@@ -94,7 +94,7 @@ Partial Public Class Form1
                                 damageTexts.Add(New DamageText With {
                                 .X = g.X,
                                 .Y = g.Y,
-                                .Text = InitializeDamage("+40")
+                                .Text = InitializeDamage("+" & TILE * combo)
                             })
                             End If
 
