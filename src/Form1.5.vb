@@ -34,6 +34,7 @@ Partial Public Class Form1
                     New Point(bulletX + 14, bulletY + 4),
                     New Point(bulletX + 10, bulletY + 6)
                 }
+                g.FillPolygon(Brushes.Gold, tip)
                 g.DrawRectangle(Pens.Black, bulletRect)
 
                 ' Very small muzzle flash
