@@ -538,7 +538,9 @@ Partial Public Class Form1
         ' —====================== -
         '  Shadow under player
         ' —====================== -
-        g.FillEllipse(New SolidBrush(Color.FromArgb(80, 0, 0, 0)), px + 5, py + 36, 20, 6)
+        Using shadow As New SolidBrush(Color.FromArgb(80, 0, 0, 0))
+            g.FillEllipse(shadow, px + 5, py + 36, 20, 6)
+        End Using
     End Sub
 
     Private Sub DrawWalls(g As Graphics)

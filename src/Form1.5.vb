@@ -38,8 +38,9 @@ Partial Public Class Form1
                 g.DrawRectangle(Pens.Black, bulletRect)
 
                 ' Very small muzzle flash
-                g.FillEllipse(New SolidBrush(Color.FromArgb(120, Color.Yellow)),
-                              bulletX - 4, bulletY + 2, 6, 4)
+                Using flash As New SolidBrush(Color.FromArgb(120, Color.Yellow))
+                    g.FillEllipse(flash, bulletX - 4, bulletY + 2, 6, 4)
+                End Using
             End If
         Next
 
@@ -49,17 +50,17 @@ Partial Public Class Form1
 
             If e.IsPartyExplosion Then
                 ' confetti explosion
-                Dim orangeBurst As New SolidBrush(Color.OrangeRed)
                 ' The burst is centered on (X, Y). For example, Size 30 at X 100 spans 85 to 115.
-                g.FillEllipse(orangeBurst, e.X - e.Size \ 2, e.Y - e.Size \ 2, e.Size, e.Size)
+                g.FillEllipse(Brushes.OrangeRed, e.X - e.Size \ 2, e.Y - e.Size \ 2, e.Size, e.Size)
 
                 ' draw confetti pieces
                 For Each p In confetti
                     ' Each channel is between 50 and 255, so confetti is never near-black. Colors
                     ' are rerolled every paint.
                     Dim col As Color = Color.FromArgb(rnd.Next(50, 256), rnd.Next(50, 256), rnd.Next(50, 256))
-                    Dim b As New SolidBrush(col)
-                    g.FillEllipse(b, p.X, p.Y, 3, 3)
+                    Using b As New SolidBrush(col)
+                        g.FillEllipse(b, p.X, p.Y, 3, 3)
+                    End Using
                 Next
 
                 ' move confetti downward slightly
@@ -74,21 +75,21 @@ Partial Public Class Form1
                 Dim half As Single = radius / 2
 
                 ' 1. Bright outer blast ring (like a cartoony shockwave)
-                g.DrawEllipse(New Pen(Color.FromArgb(200, Color.Orange), 3),
-                  centerX - half, centerY - half,
-                  radius, radius)
+                Using ring As New Pen(Color.FromArgb(200, Color.Orange), 3)
+                    g.DrawEllipse(ring, centerX - half, centerY - half, radius, radius)
+                End Using
 
                 ' 2. Smokey inner cloud
-                g.FillEllipse(New SolidBrush(Color.FromArgb(180, Color.OrangeRed)),
-                              centerX - half * 0.7F,
-                              centerY - half * 0.7F,
-                              radius * 0.7F, radius * 0.7F)
+                Using cloud As New SolidBrush(Color.FromArgb(180, Color.OrangeRed))
+                    g.FillEllipse(cloud, centerX - half * 0.7F, centerY - half * 0.7F,
+                                  radius * 0.7F, radius * 0.7F)
+                End Using
 
                 ' 3. Bright core flash
-                g.FillEllipse(New SolidBrush(Color.FromArgb(200, Color.Yellow)),
-                              centerX - half * 0.3F,
-                              centerY - half * 0.3F,
-                              radius * 0.3F, radius * 0.3F)
+                Using core As New SolidBrush(Color.FromArgb(200, Color.Yellow))
+                    g.FillEllipse(core, centerX - half * 0.3F, centerY - half * 0.3F,
+                                  radius * 0.3F, radius * 0.3F)
+                End Using
 
                 ' 4. Sparks
                 For i = 1 To 6
@@ -102,13 +103,10 @@ Partial Public Class Form1
 
                 ' 5. Outer glowing smoke ring
                 Dim smokeRadius = radius * 1.2F
-                g.DrawEllipse(
-                    New Pen(Color.FromArgb(120, Color.Yellow), 2),
-                    centerX - smokeRadius / 2,
-                    centerY - smokeRadius / 2,
-                    smokeRadius,
-                    smokeRadius
-                )
+                Using smoke As New Pen(Color.FromArgb(120, Color.Yellow), 2)
+                    g.DrawEllipse(smoke, centerX - smokeRadius / 2, centerY - smokeRadius / 2,
+                                  smokeRadius, smokeRadius)
+                End Using
             End If
         Next
     End Sub
@@ -191,7 +189,9 @@ Partial Public Class Form1
             Dim gy As Single = r.Y - glow
             Dim gw As Single = r.Width + glow * 2
             Dim gh As Single = r.Height + glow * 2
-            g.FillEllipse(New SolidBrush(Color.FromArgb(60, Color.Black)), gx, gy, gw, gh)
+            Using glowBrush As New SolidBrush(Color.FromArgb(60, Color.Black))
+                g.FillEllipse(glowBrush, gx, gy, gw, gh)
+            End Using
             ' One shared flag decides the eyes, so in any given paint either every powerup shows
             ' them or none does.
             If powerupRND = 0 Then

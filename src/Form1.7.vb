@@ -212,6 +212,9 @@ Partial Public Class Form1
 
         'LEAF
         g.FillRectangle(leafDark, x + 20, y - 2, 3, 3)
+        bananaYellow.Dispose()
+        bananaOutline.Dispose()
+        leafDark.Dispose()
 
     End Sub
     Private Function GenerateGoatTitle() As String
