@@ -63,10 +63,13 @@ Partial Public Class Form1
                     End Using
                 Next
 
-                ' move confetti downward slightly
-                For i = 0 To confetti.Count - 1
-                    confetti(i) = New Point(confetti(i).X, confetti(i).Y + 1)
-                Next
+                ' move confetti downward slightly; the pieces are shared, so only the first party
+                ' explosion moves them
+                If e Is explosions.Find(Function(x) x.IsPartyExplosion) Then
+                    For i = 0 To confetti.Count - 1
+                        confetti(i) = New Point(confetti(i).X, confetti(i).Y + 1)
+                    Next
+                End If
             Else
                 ' REAL CARTOON EXPLOSION
                 Dim centerX As Single = e.X
