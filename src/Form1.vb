@@ -297,8 +297,8 @@ Partial Public Class Form1
             Next
         End While
 
-        ' An unreachable goal and a goal equal to start both give an empty queue, and callers
-        ' cannot tell them apart.
+        ' An unreachable goal and a goal equal to start both give an empty queue, so a caller
+        ' that must tell them apart compares start and goal itself.
         If Not cameFrom.ContainsKey(goal) Then Return New Queue(Of Point)
 
         Dim path As New Stack(Of Point)
