@@ -639,9 +639,9 @@ Partial Public Class Form1
             infectedTimer = 50
             Return
         End If
-        ' TILE doubles as the odds here. Besides an empty path, a path is refreshed with a 1 in 40
-        ' chance per call, and UpdateGoatPath still honours PathCooldown.
-        If g.Path.Count = 0 OrElse rnd.Next(TILE) = 0 Then
+        ' Besides an empty path, a path is refreshed with a 1 in 40 chance per call, and
+        ' UpdateGoatPath still honours PathCooldown.
+        If g.Path.Count = 0 OrElse rnd.Next(40) = 0 Then
             UpdateGoatPath(g)
         End If
         If g.Path.Count > 0 Then

@@ -28,7 +28,7 @@ Partial Public Class Form1
                         .X = g.X,
                         .Y = g.Y - 15,
                         .Text = lines(rnd.Next(lines.Length)),
-                        .Life = TILE})
+                        .Life = 40})
             followTimer = 50
         End If
 
@@ -174,7 +174,7 @@ Partial Public Class Form1
            .X = g.X,
            .Y = g.Y - 15,
            .Text = lines(rnd.Next(lines.Length)),
-           .Life = TILE
+           .Life = 40
        })
         End If
 
@@ -220,7 +220,7 @@ Partial Public Class Form1
         .X = currentGoat.X,
         .Y = currentGoat.Y - 15,
         .Text = lines(rnd.Next(lines.Length)),
-        .Life = TILE
+        .Life = 40
                         })
 
             closestTimer = 50
@@ -349,7 +349,7 @@ Partial Public Class Form1
                        .X = g.X,
                        .Y = g.Y - 15,
                        .Text = lines(rnd.Next(lines.Length)),
-                       .Life = TILE
+                       .Life = 40
                    })
                 End If
 
@@ -463,7 +463,7 @@ Partial Public Class Form1
            .X = g.X,
            .Y = g.Y - 15,
            .Text = lines(rnd.Next(lines.Length)),
-           .Life = TILE
+           .Life = 40
             })
         End If
 
@@ -598,7 +598,7 @@ Partial Public Class Form1
         .X = freeX,
         .Y = freeY,
         .Text = lines(rnd.Next(lines.Length)),
-        .Life = TILE
+        .Life = 40
                     })
                 Return New Point(freeX, freeY)
             End If
@@ -620,7 +620,7 @@ Partial Public Class Form1
         .X = 200,
         .Y = 200,
         .Text = "Fine... use the default.",
-        .Life = TILE})
+        .Life = 40})
         ' Returned after 500 failed attempts, with no wall or path check.
         Return New Point(200, 200)
     End Function

@@ -3,9 +3,6 @@ Imports System.IO
 Partial Public Class Form1
     Inherits Form
 
-    ''' <summary>
-    ''' GridMaxX also serves as the brick width when drawing walls.
-    ''' </summary>
     Private Const GridMaxX As Integer = 24
     Private at As Random
 
@@ -87,14 +84,14 @@ Partial Public Class Form1
                                 ' Normal goat chain kill reward
                                 combo += 1
                                 comboTimer = 120
-                                ' The chain reward grows by TILE (40) for each step while the
+                                ' The chain reward grows by 40 for each step while the
                                 ' combo lasts. The third chained kill adds 120, plus the 15 for
                                 ' the hit below, for 135 in all.
-                                score += TILE * combo
+                                score += 40 * combo
                                 damageTexts.Add(New DamageText With {
                                 .X = g.X,
                                 .Y = g.Y,
-                                .Text = InitializeDamage("+" & TILE * combo)
+                                .Text = InitializeDamage("+" & 40 * combo)
                             })
                             End If
 
@@ -223,7 +220,7 @@ Partial Public Class Form1
                         .X = x,
                         .Y = y,
                         .Size = 30,
-                        .Life = TILE,
+                        .Life = 40,
                         .IsPartyExplosion = True
                             })
 
@@ -267,15 +264,15 @@ Partial Public Class Form1
                         .Size = 20,
                         .Life = 25
                             })
-                ' This makes 20 particles with velocities from -4 to 4 on each axis. They live
-                ' TILE (40) frames.
+                ' This makes 20 particles with velocities from -4 to 4 on each axis. They live 40
+                ' frames.
                 For i = 0 To 19
                     particles.Add(New Particle With {
                         .X = x,
                         .Y = y,
                          .VX = rnd.Next(-4, 5),
                     .VY = rnd.Next(-4, 5),
-                      .Life = TILE
+                      .Life = 40
                         })
                 Next
             End If
@@ -596,7 +593,7 @@ Partial Public Class Form1
 
         ' bricks
         Dim brickHeight As Integer = 12
-        Dim brickWidth As Integer = GridMaxX
+        Dim brickWidth As Integer = 24
 
         For y = r.Top To r.Bottom Step brickHeight
             ' offset every other row
@@ -628,7 +625,7 @@ Partial Public Class Form1
 
         ' bricks
         Dim brickHeight As Integer = 12
-        Dim brickWidth As Integer = GridMaxX
+        Dim brickWidth As Integer = 24
 
         For y = r.Top To r.Bottom Step brickHeight
             Dim offset As Integer = If((y \ brickHeight Mod 2 = 0), 0, brickWidth \ 2)

@@ -314,8 +314,8 @@ Partial Public Class Form1
 
     End Sub
     Private Sub DrawShopItem(g As Graphics, key As Integer, name As String, price As Integer, y As Integer)
-        ' The row starts 5 px above the text baseline y and is TILE high.
-        Dim itemRect As New Rectangle(260, y - 5, 380, TILE)
+        ' The row starts 5 px above the text baseline y and is 40 high.
+        Dim itemRect As New Rectangle(260, y - 5, 380, 40)
         Using b As New SolidBrush(Color.FromArgb(100, 50, 50, 50))
             g.FillRectangle(b, itemRect)
         End Using
@@ -387,9 +387,9 @@ Partial Public Class Form1
             eclipseTimer = 120 ' lasts 2 seconds at 60 FPS
         End If
         If eclipseTimer > 0 Then
-            ' The eclipse adds TILE to the alpha for as long as the timer runs, which darkens the
+            ' The eclipse adds 40 to the alpha for as long as the timer runs, which darkens the
             ' overlay.
-            t += TILE
+            t += 40
             eclipseTimer -= 1
         End If
         ' Color.FromArgb throws unless alpha is between 0 and 255.
@@ -405,7 +405,7 @@ Partial Public Class Form1
         Dim portalName() As String = {
             "Goat Dimension", "Totally Safe Portal", "Probably Not Explosive", "Goat HQ", "Do Not Enter (Seriously)", "Mystery Goat Tunnel", "Portal To Bad Decisions", "Goat Party Inside"}
         For Each p In portals
-            g.DrawEllipse(Pens.Purple, p.X, p.Y, TILE, TILE)
+            g.DrawEllipse(Pens.Purple, p.X, p.Y, 40, 40)
             ' Both rings and the fill share the same center at p + 20: the outer ring is offset -1
             ' with size 42, and the fill +1 with size 38.
             g.DrawEllipse(Pens.Coral, p.X - 1, p.Y - 1, 42, 42)
@@ -628,8 +628,8 @@ Partial Public Class Form1
         ' items refers to the same list as sampleItems, so the Add below changes both.
         Dim items = sampleItems
         Dim rndd As New Random()
-        ' The extra joke entry appears with a chance of TILE in 100 each time the menu is built.
-        If rndd.Next(100) < TILE Then
+        ' The extra joke entry appears with a chance of 40 in 100 each time the menu is built.
+        If rndd.Next(100) < 40 Then
             Dim extraNames() As String = {
                 "Pet The Goat", "Summon Goat Council", "Free Banana", "Enable Goat Mode", "Press For Chaos"}
 

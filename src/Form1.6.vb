@@ -152,7 +152,7 @@ Partial Public Class Form1
             damageTexts.Add(New DamageText With {
             .X = playerX, .Y = playerY,
             .Text = "PANIC SHOT!",
-            .Life = TILE
+            .Life = 40
         })
             For i = -3 To 3
                 ' The spread is added to both components, so shots shift along the diagonal
@@ -198,7 +198,7 @@ Partial Public Class Form1
             damageTexts.Add(New DamageText With {
             .X = playerX, .Y = playerY,
             .Text = "OOPS! Wrong way!",
-            .Life = TILE
+            .Life = 40
         })
             dir = New PointF(-dir.X, -dir.Y)
         End If
@@ -223,7 +223,7 @@ Partial Public Class Form1
             damageTexts.Add(New DamageText With {
             .X = playerX, .Y = playerY,
             .Text = "GOAT DASH!",
-            .Life = TILE
+            .Life = 40
         })
         End If
 
@@ -341,7 +341,7 @@ Partial Public Class Form1
             .X = playerX,
             .Y = playerY,
             .Text = messages(r.Next(messages.Length)),
-            .Life = TILE
+            .Life = 40
         })
         End If
     End Sub
@@ -389,7 +389,7 @@ Partial Public Class Form1
                         damageTexts.Add(New DamageText With {
                             .X = playerX, .Y = playerY,
                             .Text = "SLIPPERY!",
-                            .Life = TILE
+                            .Life = 40
                     })
                     Case 8
                         ' Rubber Chicken
@@ -487,9 +487,9 @@ Partial Public Class Form1
             Next
             If g.Timer <= 0 Then
                 TriggerExplosion(g.X, g.Y)
-                ' This visual explosion is added on top of TriggerExplosion. It uses TILE (40) for
+                ' This visual explosion is added on top of TriggerExplosion. It uses 40 for
                 ' both size and life.
-                explosions.Add(New Explosion With {.X = g.X, .Y = g.Y, .Size = TILE, .Life = TILE})
+                explosions.Add(New Explosion With {.X = g.X, .Y = g.Y, .Size = 40, .Life = 40})
                 grenades.RemoveAt(i)
             End If
         Next
@@ -588,8 +588,8 @@ Partial Public Class Form1
             ' flipped outward. The 1.2 factor makes each further hit faster.
             g.VX = Math.Abs(g.VX) * 1.2
             hitWall = True
-        ElseIf g.X > ClientSize.Width - TILE Then
-            g.X = ClientSize.Width - TILE
+        ElseIf g.X > ClientSize.Width - 40 Then
+            g.X = ClientSize.Width - 40
             g.VX = -Math.Abs(g.VX) * 1.2
             hitWall = True
         End If
@@ -599,8 +599,8 @@ Partial Public Class Form1
             g.Y = 10
             g.VY = Math.Abs(g.VY) * 1.2
             hitWall = True
-        ElseIf g.Y > ClientSize.Height - TILE Then
-            g.Y = ClientSize.Height - TILE
+        ElseIf g.Y > ClientSize.Height - 40 Then
+            g.Y = ClientSize.Height - 40
             g.VY = -Math.Abs(g.VY) * 1.2
             hitWall = True
         End If
@@ -665,7 +665,7 @@ Partial Public Class Form1
             .X = playerX,
             .Y = playerY,
             .Text = "WRONG WEAPON!",
-            .Life = TILE
+            .Life = 40
         })
         End If
 
@@ -685,7 +685,7 @@ Partial Public Class Form1
             Case WeaponType.Sniper
                 ' Doubling the aim vector doubles the bullet speed.
                 SpawnBullet(dir.X * 2, dir.Y * 2)
-                shootCooldown = TILE
+                shootCooldown = 40
             Case WeaponType.BananaLauncher
                 ' The banana uses the facing direction, not the mouse aim, and starts at the
                 ' player's corner. The recoil below still uses the mouse aim.
@@ -696,11 +696,11 @@ Partial Public Class Form1
                 .DY = faceY * 3,
                 .IsBanana = True
             })
-                shootCooldown = TILE
+                shootCooldown = 40
                 damageTexts.Add(New DamageText With {
                 .X = playerX, .Y = playerY,
                 .Text = "BANANA!",
-                .Life = TILE
+                .Life = 40
             })
         End Select
         ApplyRecoil(dir)
@@ -739,7 +739,7 @@ Partial Public Class Form1
             .X = b.X,
             .Y = b.Y,
             .Text = msgs(rnd.Next(msgs.Length)),
-            .Life = TILE
+            .Life = 40
         })
         End If
     End Sub

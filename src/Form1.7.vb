@@ -479,7 +479,7 @@ Partial Public Class Form1
     Class DamageText
         Public X, Y As Integer
         Public Text As String
-        Public Life As Integer = TILE
+        Public Life As Integer = 40
     End Class
     Class Portal
         Public X As Integer
@@ -634,7 +634,7 @@ Partial Public Class Form1
 
                 g.DrawString(txt, MenuFont, brush, startX, y)
 
-                y += TILE
+                y += 40
             Next
         End Sub
         Public Sub Draw(g As Graphics, screenWidth As Integer, startY As Integer)
@@ -679,7 +679,7 @@ Partial Public Class Form1
 
                 g.DrawString(txt, MenuFont, brush, x, yyy)
 
-                y += TILE
+                y += 40
             Next
         End Sub
 

@@ -441,9 +441,9 @@ Partial Public Class Form1
                 ' failure is not rebuilt here, so SpawnLevel rebuilds once more at the end.
                 BuildGrid()
 
-                ' The divisor 40 equals TILE, so this is the player's grid cell. For example,
-                ' (300, 300) gives cell (7, 7). A player off the grid starts from an edge cell.
-                Dim startPoint = ClampGrid(New Point(playerX \ 40, playerY \ 40))
+                ' This is the player's grid cell. For example, (300, 300) gives cell (7, 7). A player
+                ' off the grid starts from an edge cell.
+                Dim startPoint = ClampGrid(New Point(playerX \ TILE, playerY \ TILE))
                 Dim endPoint As New Point(12, 9)
 
                 Dim path = FindPath(startPoint, endPoint)
