@@ -207,7 +207,7 @@ Partial Public Class Form1
                     damageTexts.Add(New DamageText With {
                     .X = CInt(p.X),
                     .Y = CInt(p.Y),
-                    .Text = InitializeDamage(msg)})
+                    .Text = DamageTextOrJoke(msg)})
                 End If
 
                 particles.RemoveAt(i)
@@ -240,7 +240,7 @@ Partial Public Class Form1
                 rect = New Rectangle(newX, newY, rect.Width, rect.Height)
                 w.Hit(rnd)
                 If w.LastComplaint <> "" Then
-                    damageTexts.Add(New DamageText With {.X = w.Rect.X, .Y = w.Rect.Y, .Text = InitializeDamage(w.LastComplaint)})
+                    damageTexts.Add(New DamageText With {.X = w.Rect.X, .Y = w.Rect.Y, .Text = DamageTextOrJoke(w.LastComplaint)})
                 End If
                 If rnd.Next(4000) = 0 Then
                     Dim wallComplaints() As String = {
@@ -280,7 +280,7 @@ Partial Public Class Form1
                     damageTexts.Add(New DamageText With {
                         .X = w.Rect.X,
                         .Y = w.Rect.Y - 20,
-                        .Text = InitializeDamage(msg)
+                        .Text = DamageTextOrJoke(msg)
                     })
                 End If
             End If
@@ -346,7 +346,7 @@ Partial Public Class Form1
                 damageTexts.Add(New DamageText With {
                         .X = playerX,
                         .Y = playerY - 20,
-                        .Text = InitializeDamage(selectedError)
+                        .Text = DamageTextOrJoke(selectedError)
                     })
 
             End If

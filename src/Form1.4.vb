@@ -53,7 +53,7 @@ Partial Public Class Form1
                     damageTexts.Add(New DamageText With {
                     .X = g.X,
                     .Y = g.Y,
-                    .Text = InitializeDamage("+100")
+                    .Text = DamageTextOrJoke("+100")
                 })
                 End If
             End If
@@ -78,7 +78,7 @@ Partial Public Class Form1
                                 damageTexts.Add(New DamageText With {
                                 .X = g.X,
                                 .Y = g.Y,
-                                .Text = InitializeDamage("+500")
+                                .Text = DamageTextOrJoke("+500")
                             })
                             Else
                                 ' Normal goat chain kill reward
@@ -91,7 +91,7 @@ Partial Public Class Form1
                                 damageTexts.Add(New DamageText With {
                                 .X = g.X,
                                 .Y = g.Y,
-                                .Text = InitializeDamage("+" & 40 * combo)
+                                .Text = DamageTextOrJoke("+" & 40 * combo)
                             })
                             End If
 
@@ -144,7 +144,7 @@ Partial Public Class Form1
         Next
     End Sub
 
-    Private Function InitializeDamage(text2 As String) As String
+    Private Function DamageTextOrJoke(text As String) As String
 
         ' This is a 1 in 10000 roll. The ElseIf draws a fresh number, so the second set also
         ' appears about 1 time in 10000. Otherwise the given text is returned unchanged.
@@ -203,7 +203,7 @@ Partial Public Class Form1
             Return goatDamageTexts(rnd.Next(goatDamageTexts.Length))
 
         Else
-            Return text2
+            Return text
         End If
 
     End Function
