@@ -369,20 +369,20 @@ Partial Public Class Form1
         ' The thresholds are checked from lowest to highest, so each score gets exactly one
         ' message.
         If highScore = 0 Then
-            hscoreText = "High Score: 0 — even the goats are disappointed. 🐐"
+            highScoreText = "High Score: 0 — even the goats are disappointed. 🐐"
         ElseIf highScore < 500 Then
-            hscoreText = "High Score: " & highScore & " — rookie numbers!"
+            highScoreText = "High Score: " & highScore & " — rookie numbers!"
         ElseIf highScore < 2000 Then
-            hscoreText = "High Score: " & highScore & " — respectable goat fighting."
+            highScoreText = "High Score: " & highScore & " — respectable goat fighting."
         ElseIf highScore < 10000 Then
-            hscoreText = "High Score: " & highScore & " — goats fear you now."
+            highScoreText = "High Score: " & highScore & " — goats fear you now."
         Else
-            hscoreText = "High Score: " & highScore & " — are you secretly a goat terminator?!"
+            highScoreText = "High Score: " & highScore & " — are you secretly a goat terminator?!"
         End If
         ' Sarcastic high score text
 
         If rnd.Next(200) = 0 Then
-            hscoreText = "Developer note: This high score looks suspicious... 👀"
+            highScoreText = "Developer note: This high score looks suspicious... 👀"
         End If
     End Sub
 
@@ -399,7 +399,7 @@ Partial Public Class Form1
         If score > highScore Then
             highScore = score
             File.WriteAllText(saveFile, highScore.ToString())
-            Dim hscoreTexts As String() =
+            Dim newHighScoreTexts As String() =
             {
                 "NEW HIGH SCORE!!! 🎉",
                 "The goats are terrified now. 🐐",
@@ -419,10 +419,10 @@ Partial Public Class Form1
                 "You’ve officially gone full goat mode! 🐐🔥"
             }
 
-            hscoreText2 = hscoreTexts(rnd.Next(hscoreTexts.Length))
+            newHighScoreText = newHighScoreTexts(rnd.Next(newHighScoreTexts.Length))
 
             If rnd.Next(200) = 0 Then
-                hscoreText2 += "Developer: Wait... how did you even get that score?! 👀"
+                newHighScoreText += "Developer: Wait... how did you even get that score?! 👀"
             End If
         End If
     End Sub
@@ -466,7 +466,7 @@ Partial Public Class Form1
         "💥 Goat infection won!" & vbCrLf &
             $"Score: {score}" & vbCrLf &
             $"High Score: {highScore}" & vbCrLf & vbCrLf &
-            $"{hscoreText2}" & vbCrLf &
+            $"{newHighScoreText}" & vbCrLf &
             gameOverText & vbCrLf & vbCrLf &
             "Play again?",
         "Game Over",

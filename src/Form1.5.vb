@@ -673,7 +673,7 @@ Partial Public Class Form1
         mainMenu.Draw(g, ClientSize.Width, 250)
 
         ' Draw high score at bottom (reserved for later)
-        DrawCentered(g, hscoreText, smallFont, 450)
+        DrawCentered(g, highScoreText, smallFont, 450)
     End Sub
     Private Sub DrawCentered(g As Graphics, text As String, font As Font, y As Integer)
         Dim sz = g.MeasureString(text, font)

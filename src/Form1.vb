@@ -106,8 +106,8 @@ Partial Public Class Form1
     Dim followTimer As Integer = 0
     Dim infectedTimer As Integer = 0
     Dim closestTimer As Integer = 0
-    Dim hscoreText As String
-    Dim hscoreText2 As String
+    Dim highScoreText As String
+    Dim newHighScoreText As String
     Dim fakeWallRND As Integer
     Dim brickWallRND As Integer
     Dim brickWallRND2 As Integer

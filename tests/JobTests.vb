@@ -7,7 +7,7 @@ Public Class JobTests
         Using game As New GameDriver(savedHighScore:="750")
             Assert.Equal(New Size(900, 700), game.Form.Size)
             Assert.True(game.Form.Text.StartsWith("Exploding Goat Rescue") OrElse game.Form.Text = "GOAT APOCALYPSE MODE ACTIVATED")
-            Assert.Equal("High Score: 750 — respectable goat fighting.", game("hscoreText"))
+            Assert.Equal("High Score: 750 — respectable goat fighting.", game("highScoreText"))
             Dim screen = game.Paint()
             Dim row = Function(top As Integer, test As Func(Of Color, Boolean)) Enumerable.Range(0, 900).Any(Function(x) Enumerable.Range(top, 30).Any(Function(y) test(screen.GetPixel(x, y))))
             Dim black = Function(c As Color) c.R < 60 AndAlso c.G < 60 AndAlso c.B < 60
@@ -473,7 +473,7 @@ Public Class JobTests
         End Using
         Using nextStart As New GameDriver(configHome:=Path.GetDirectoryName(saveDir))
             Assert.Equal(2500, nextStart("highScore"))
-            Assert.Equal("High Score: 2500 — goats fear you now.", nextStart("hscoreText"))
+            Assert.Equal("High Score: 2500 — goats fear you now.", nextStart("highScoreText"))
         End Using
     End Sub
 

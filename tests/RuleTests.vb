@@ -216,7 +216,7 @@ Public Class RuleTests
     <InlineData("10000", "High Score: 10000 — are you secretly a goat terminator?!")>
     Public Sub HighScoreTiersOnLoad(saved As String, shown As String)
         Using game As New GameDriver(savedHighScore:=saved)
-            Assert.Equal(shown, game("hscoreText"))
+            Assert.Equal(shown, game("highScoreText"))
         End Using
     End Sub
 
@@ -227,11 +227,11 @@ Public Class RuleTests
             game("score") = 100
             game.Call("SaveHighScore")
             Assert.Equal("100", File.ReadAllText(saved))
-            Assert.Null(game("hscoreText2"))
+            Assert.Null(game("newHighScoreText"))
             game("score") = 101
             game.Call("SaveHighScore")
             Assert.Equal("101", File.ReadAllText(saved))
-            Assert.NotNull(game("hscoreText2"))
+            Assert.NotNull(game("newHighScoreText"))
         End Using
     End Sub
 
