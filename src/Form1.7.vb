@@ -149,12 +149,12 @@ Partial Public Class Form1
                 ' The player counts as stuck when its position equals the snapshot from the
                 ' previous infected goat, or from the previous call for the first one. Either
                 ' branch below can still change the position.
-                If playerX = playerX2 And playerY = playerY2 Then
+                If playerX = lastPlayerX And playerY = lastPlayerY Then
 
                     ' AIdist must be at least 1 here, or Next throws. The result is 1 to AIdist-1,
                     ' or 1 when AIdist is 1. AIdirX and AIdirY below use 1 for a positive offset
                     ' and 2 for a negative one; a zero offset keeps the old value.
-                    AIdist2 = rnd.Next(1, AIdist)
+                    AIstepsLeft = rnd.Next(1, AIdist)
 
                     'SET DIRECTION
                     If dx > 0 Then AIdirX = 1
@@ -188,8 +188,8 @@ Partial Public Class Form1
                 ' This snapshot is taken once per infected goat. So in a single call, every
                 ' infected goat after the first finds the position unchanged and takes the stuck
                 ' branch.
-                playerX2 = playerX
-                playerY2 = playerY
+                lastPlayerX = playerX
+                lastPlayerY = playerY
 
             End If
 

@@ -19,8 +19,8 @@ Partial Public Class Form1
     Dim playerX As Integer = 300
     Dim playerY As Integer = 300
 
-    Dim playerX2 As Integer = 300
-    Dim playerY2 As Integer = 300
+    Dim lastPlayerX As Integer = 300
+    Dim lastPlayerY As Integer = 300
 
     Dim AIdist As Integer = 2
 
@@ -82,7 +82,7 @@ Partial Public Class Form1
     Dim comboTimer As Integer = 0
     Dim playerAI As Boolean = False
     Dim maxVel As Double = 6
-    Dim AIdist2 As Integer = 0
+    Dim AIstepsLeft As Integer = 0
     Dim AIdirX As Integer = 0
     Dim AIdirY As Integer = 0
     ''' <summary>
@@ -719,9 +719,9 @@ Partial Public Class Form1
         If playerAI Then
             ' While a scripted move is active, the player walks 1 px per tick. Collision is
             ' resolved after every pixel so walls stop the move.
-            If AIdist2 > 0 Then
+            If AIstepsLeft > 0 Then
 
-                AIdist2 -= 1
+                AIstepsLeft -= 1
 
                 If AIdirX = 1 Then playerX += 1
                 If AIdirX = 2 Then playerX -= 1
