@@ -615,14 +615,14 @@ Partial Public Class Form1
                 Dim txt = items(i).Text
                 txt = "> " & txt
                 Dim size = g.MeasureString(txt, MenuFont)
-                Dim x As Object = (screenWidth - size.Width) / 2
+                Dim x As Single = (screenWidth - size.Width) / 2
                 If x < longestWidth Then
                     longestWidth = x
                 End If
             Next
 
             'Second pass: draw all items at the same left starting point
-            Dim startX As Object = longestWidth
+            Dim startX As Integer = longestWidth
 
             For i As Integer = 0 To items.Count - 1
                 Dim txt = items(i).Text
@@ -648,16 +648,16 @@ Partial Public Class Form1
                 Dim txt = items(i).Text
                 txt = "> " & txt
                 Dim size = g.MeasureString(txt, MenuFont)
-                Dim x As Object = (screenWidth - size.Width) / 2
+                Dim x As Single = (screenWidth - size.Width) / 2
                 If x < longestWidth Then
                     longestWidth = x
                 End If
             Next
 
             'Second pass: draw all items at the same left starting point
-            Dim startX As Object = longestWidth
+            Dim startX As Integer = longestWidth
 
-            Dim rvrbst As New Random
+            Dim jitter As New Random
 
             For i As Integer = 0 To items.Count - 1
                 Dim txt = items(i).Text
@@ -668,16 +668,16 @@ Partial Public Class Form1
                 Dim brush = If(i = selectedIndex, SelectedBrush, NormalBrush)
 
                 Dim x = startX
-                Dim yyy = y
+                Dim itemY = y
 
                 If i = selectedIndex Then
                     ' Next(-1, 1) yields only -1 or 0, so the selected item shakes left and up
                     ' only.
-                    x += rvrbst.Next(-1, 1)
-                    yyy += rvrbst.Next(-1, 1)
+                    x += jitter.Next(-1, 1)
+                    itemY += jitter.Next(-1, 1)
                 End If
 
-                g.DrawString(txt, MenuFont, brush, x, yyy)
+                g.DrawString(txt, MenuFont, brush, x, itemY)
 
                 y += 40
             Next
