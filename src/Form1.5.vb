@@ -237,7 +237,6 @@ Partial Public Class Form1
                 "Press F to pay respects.",
                 "This is embarrassing."
             }
-            Dim randomWarning As New Random()
             ' DrawUIRND indexes the five warnings, so it must stay within 0..4.
             Dim warningText = warnings(DrawUIRND)
 
@@ -267,7 +266,6 @@ Partial Public Class Form1
             "Buy something, I have rent to pay.",
             "Best upgrades in town!* (*only shop in town)"
         }
-        Dim shopRand As New Random()
         ' shopRND must stay within 0..4 to index shopjokes.
         Dim shopText As String = shopjokes(shopRND)
         g.DrawString(shopText, uiFont, Brushes.LightGreen, 260, 380)
@@ -277,11 +275,6 @@ Partial Public Class Form1
     Private Sub DrawMiniMap(g As Graphics)
         Dim mapScale As Double = 0.1
         'actually draw red enemy dots
-        Dim rndd As New Random()
-        Dim specialIndex As Integer = -1
-        If goats.Count > 0 Then
-            specialIndex = rndd.Next(goats.Count)
-        End If
 
         For i = 0 To goats.Count - 1
             Dim g0 = goats(i)
@@ -370,7 +363,7 @@ Partial Public Class Form1
                 t.X = 880 - textWidth
             End If
 
-            g.DrawString(t.Text, smallFont, Brushes.SlateGray, CSng(t.X), CSng(t.Y))
+            g.DrawString(t.Text, smallFont, Brushes.SlateGray, t.X, t.Y)
         Next
     End Sub
 
@@ -401,7 +394,6 @@ Partial Public Class Form1
         End If
     End Sub
     Private Sub DrawPortals(g As Graphics)
-        Dim portalRand As New Random()
         Dim portalName() As String = {
             "Goat Dimension", "Totally Safe Portal", "Probably Not Explosive", "Goat HQ", "Do Not Enter (Seriously)", "Mystery Goat Tunnel", "Portal To Bad Decisions", "Goat Party Inside"}
         For Each p In portals
@@ -620,13 +612,11 @@ Partial Public Class Form1
     End Sub
 
     Private Sub SetupMenu()
-        Dim sampleItems As New List(Of MenuItem) From {
+        Dim items As New List(Of MenuItem) From {
             New MenuItem("Start Game", AddressOf StartGame),
             New MenuItem("Options", AddressOf ShowOptions),
             New MenuItem("Quit", AddressOf QuitGame)
         }
-        ' items refers to the same list as sampleItems, so the Add below changes both.
-        Dim items = sampleItems
         Dim rndd As New Random()
         ' The extra joke entry appears with a chance of 40 in 100 each time the menu is built.
         If rndd.Next(100) < 40 Then
