@@ -371,7 +371,6 @@ Partial Public Class Form1
         ' Sine maps into 0..2, so t swings between 0 and 8 alpha. For example, worldTime 0 gives
         ' sin 0 and t = 4.
         Dim t As Integer = CInt((Math.Sin(worldTime / 500) + 1) * 4)
-        'ADD RANDOM ECLIPSE
         Static eclipseTimer As Integer
         Static rndEclips As New Random()
         ' The eclipse can only start while none is running, with a 1-in-4000 chance per paint. Its
@@ -429,7 +428,7 @@ Partial Public Class Form1
                 finalBrush = PartRNDCol(colrand.Next(PartRNDCol.Length))
             End If
 
-            ' 3. Draw small rectangle particles for extra chaos
+            ' Draw small rectangle particles for extra chaos
             g.FillRectangle(finalBrush, fx, fy, 3, 3)
         Next
     End Sub

@@ -6,8 +6,6 @@ Partial Public Class Form1
     Private Const GridMaxY As Integer = 17
 
 
-#Region "NEW GAMEPLAY SYSTEMS"
-
 #Region "SCREEN SHAKE"
     Private Sub ApplyScreenShake(g As Graphics)
         Static r As New Random
@@ -236,8 +234,6 @@ Partial Public Class Form1
 
 
     End Sub
-#End Region
-
 #End Region
 
 #Region "INPUT KEYS"
