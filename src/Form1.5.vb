@@ -332,7 +332,7 @@ Partial Public Class Form1
 
             '  hover label
             If score < price Then
-                Dim RejectRND() As String = {
+                Dim rejectLines() As String = {
                     "Maybe come back with money.",
                     "Nice try, broke hero.",
                     "Window shopping detected.",
@@ -341,7 +341,7 @@ Partial Public Class Form1
                 }
                 Dim newRND As New Random()
                 ' A new reject line is picked on every paint while hovering.
-                Dim rejectText = RejectRND(newRND.Next(RejectRND.Length))
+                Dim rejectText = rejectLines(newRND.Next(rejectLines.Length))
                 g.DrawString(rejectText, uiFont, Brushes.Orange, 270, y + 22)
             End If
 
@@ -423,9 +423,9 @@ Partial Public Class Form1
             ' About 10% of particles get a random light color each paint, so colors flicker
             ' instead of sticking to a particle.
             If colrand.Next(100) < 10 Then
-                Dim PartRNDCol() As Brush = {
+                Dim particleColors() As Brush = {
                     Brushes.White, Brushes.Pink, Brushes.LightYellow, Brushes.LightGreen}
-                finalBrush = PartRNDCol(colrand.Next(PartRNDCol.Length))
+                finalBrush = particleColors(colrand.Next(particleColors.Length))
             End If
 
             ' Draw small rectangle particles for extra chaos
@@ -434,7 +434,6 @@ Partial Public Class Form1
     End Sub
 
     Private Sub DrawGrenades(g As Graphics)
-        Static rn As New Random()
         For Each gr In grenades
             'draw grenade wrapped in tape
             Dim gxf As Single = gr.X
@@ -511,7 +510,7 @@ Partial Public Class Form1
         ' paint has a 1-in-2000 chance to start one.
         If jokeCooldown <= 0 AndAlso rndd.Next(2000) = 1 Then
 
-            Dim rndm() As String = {
+            Dim jokes() As String = {
                 "The goats are plotting.",
                 "Developer forgot to remove this.",
                 "This game contains 100% real goats.",
@@ -521,7 +520,7 @@ Partial Public Class Form1
                 "Tip: Don't explode."
             }
 
-            jokeText = rndm(rndd.Next(rndm.Length))
+            jokeText = jokes(rndd.Next(jokes.Length))
             ' The count drops by one per paint, so it lasts 3 seconds only when the form repaints
             ' 60 times a second.
             jokeCooldown = 180 ' How long 3 seconds at 60 FPS
@@ -637,10 +636,10 @@ Partial Public Class Form1
         Static rndd As New Random()
         ' Static locals keep their values for this form's lifetime, so the subtitle is picked once
         ' and stays the same across paints.
-        Static jtext As String = ""
-        Static jokeseleceted As Boolean = False
+        Static subtitle As String = ""
+        Static subtitleChosen As Boolean = False
 
-        If Not jokeseleceted Then
+        If Not subtitleChosen Then
             Dim subtitles() As String = {
                 "Now With 300% More Goats",
                 "Probably Safe",
@@ -651,12 +650,12 @@ Partial Public Class Form1
                 "Farm Chaos Simulator",
                 "The Goats Are Winning"
             }
-            jtext = subtitles(rndd.Next(subtitles.Length))
-            jokeseleceted = True
+            subtitle = subtitles(rndd.Next(subtitles.Length))
+            subtitleChosen = True
         End If
 
         ' Joke display
-        DrawCentered(g, jtext, smallFont, 160)
+        DrawCentered(g, subtitle, smallFont, 160)
 
         ' Draw game menu + game logic
         mainMenu.Draw(g, ClientSize.Width, 250)
