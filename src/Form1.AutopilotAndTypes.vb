@@ -1,9 +1,6 @@
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-
-    'Required by the Windows Form Designer
-
     Private Sub MovePlayerAI()
 
         Dim repX As Double = 0
