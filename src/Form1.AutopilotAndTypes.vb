@@ -604,7 +604,7 @@ Partial Public Class Form1
             Dim y As Integer = startY
 
             'First pass: find the widest text
-            Dim longestWidth As Integer = 9999
+            Dim startX As Integer = 9999
             ' This keeps the smallest centred left edge, which belongs to the widest item. Every
             ' item is measured with the "> " prefix, so the column doesn't shift when the
             ' selection moves. With no items nothing is drawn.
@@ -613,13 +613,12 @@ Partial Public Class Form1
                 txt = "> " & txt
                 Dim size = g.MeasureString(txt, MenuFont)
                 Dim x As Single = (screenWidth - size.Width) / 2
-                If x < longestWidth Then
-                    longestWidth = x
+                If x < startX Then
+                    startX = x
                 End If
             Next
 
             'Second pass: draw all items at the same left starting point
-            Dim startX As Integer = longestWidth
 
             For i As Integer = 0 To items.Count - 1
                 Dim txt = items(i).Text
@@ -639,20 +638,19 @@ Partial Public Class Form1
             Dim y As Integer = startY
 
             'First pass: find the widest text
-            Dim longestWidth As Integer = 9999
+            Dim startX As Integer = 9999
             ' Same column rule as Draw2.
             For i As Integer = 0 To items.Count - 1
                 Dim txt = items(i).Text
                 txt = "> " & txt
                 Dim size = g.MeasureString(txt, MenuFont)
                 Dim x As Single = (screenWidth - size.Width) / 2
-                If x < longestWidth Then
-                    longestWidth = x
+                If x < startX Then
+                    startX = x
                 End If
             Next
 
             'Second pass: draw all items at the same left starting point
-            Dim startX As Integer = longestWidth
 
             Dim jitter As New Random
 
